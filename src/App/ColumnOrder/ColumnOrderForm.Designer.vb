@@ -53,7 +53,7 @@ Partial Class ColumnOrderForm
         Me.KeyPreview = True
         Me.MaximizeBox = False
         Me.MinimizeBox = False
-        Me.Name = c.p("ZgByAG0AUwB3AGEAcABDAG8AbAB1AG0AbgBzAA==")
+        Me.Name = StringDecoder.Decode("ZgByAG0AUwB3AGEAcABDAG8AbAB1AG0AbgBzAA==")
         Me.ShowIcon = False
         Me.ShowInTaskbar = False
         Me.SizeGripStyle = System.Windows.Forms.SizeGripStyle.Hide

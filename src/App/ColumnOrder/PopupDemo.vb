@@ -51,7 +51,7 @@ Friend Class ColumnOrderForm
             ' skip the column that was clicked on
             If i <> Me.SourceColumnIndex Then
                 ' get the display name from the column text
-                SortString = StrConv(Me.SourceListView.Columns(i).Text.Replace(c.p("XwA="), c.p("IAA=")), VbStrConv.ProperCase)
+                SortString = StrConv(Me.SourceListView.Columns(i).Text.Replace(StringDecoder.Decode("XwA="), StringDecoder.Decode("IAA=")), VbStrConv.ProperCase)
                 ' add the display name and store the index
                 ItemIndex = Me.LstColumns.Items.Add(SortString)
                 Me.ColumnIndexMap(ItemIndex) = Me.SourceListView.Columns(i).Index

@@ -1199,7 +1199,7 @@ Namespace Brarevia.NetListView
                     Invalidate(True)
                 ElseIf Not m_AddOnManager Is Nothing Then
                     For iC As Integer = 0 To Columns.Count - 1
-                        m_AddOnManager.SetSortArrow(iC, SortOrder.None)
+                        m_AddOnManager.SetSortIcon(iC, SortOrder.None)
                     Next
                 End If
             End Set
@@ -2192,9 +2192,9 @@ Namespace Brarevia.NetListView
                         ' The arrow goes on the column that was requested, even if a handler
                         ' changed e.ColumnIndex.
                         If I = iColumnIndex Then
-                            m_AddOnManager.SetSortArrow(I, e.SortOrder)
+                            m_AddOnManager.SetSortIcon(I, e.SortOrder)
                         Else
-                            m_AddOnManager.SetSortArrow(I, SortOrder.None)
+                            m_AddOnManager.SetSortIcon(I, SortOrder.None)
                         End If
                     Next
                 End If
@@ -2252,22 +2252,22 @@ Namespace Brarevia.NetListView
                                     ' If the user want to enable column change display order.
                                     If m_AllowColumnSwapping AndAlso Not m_ParentForm Is Nothing Then
                                         Dim rHead As Rectangle = GetHeadedRect(eHit.Code)
-                                        Dim frmPopUp As New FilterDropDown()
-                                        frmPopUp.ListViewControl = Me
-                                        frmPopUp.ColIndex = eHit.Code
-                                        If frmPopUp.Enable() Then
+                                        Dim frmPopUp As New App.ColumnOrder.ColumnOrderForm()
+                                        frmPopUp.SourceListView = Me
+                                        frmPopUp.SourceColumnIndex = eHit.Code
+                                        If frmPopUp.LoadColumns() Then
                                             Dim pTS As Point = _
                                                 PointToScreen(New Point(rHead.X, rHead.Y + _
                                                                         rHead.Height))
                                             ' The popup opens below the header and flips above it
                                             ' when it would pass the bottom of the primary screen.
                                             ' It is then clamped to the top edge.
-                                            If (pTS.Y + frmPopUp.PopupHeight) > _
+                                            If (pTS.Y + frmPopUp.ListHeight) > _
                                                 My.Computer.Screen.Bounds.Height Then
                                                 ' Position pop form on up side
                                                 ' if form goes out of screen bound.
                                                 pTS = PointToScreen( _
-                                                 New Point(rHead.X, rHead.Y - frmPopUp.PopupHeight))
+                                                 New Point(rHead.X, rHead.Y - frmPopUp.ListHeight))
                                                 If pTS.Y < 0 Then pTS.Y = 0
                                             End If
                                             frmPopUp.Location = pTS
@@ -2276,7 +2276,7 @@ Namespace Brarevia.NetListView
                                         Else
                                             ' If the popup cannot be enabled, it is detached from
                                             ' the control and never shown.
-                                            frmPopUp.ListViewControl = Nothing
+                                            frmPopUp.SourceListView = Nothing
                                         End If
                                         frmPopUp = Nothing
                                     End If

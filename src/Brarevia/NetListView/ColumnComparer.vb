@@ -1,0 +1,36 @@
+Namespace Brarevia.NetListView
+
+    ''' <summary>Orders the rows of a NetListView by the text of one column.</summary>
+    Friend Class ColumnComparer
+        Implements IComparer
+
+        Private m_ColumnIndex As Int32
+        Private m_SortOrder As SortOrder
+        Private m_DataType As ListViewFilterDataType
+
+        Public Sub New(ByVal iColumnIndex As Int32, ByVal eSortOrder As SortOrder, _
+                       ByVal eDataType As ListViewFilterDataType)
+            m_ColumnIndex = iColumnIndex
+            m_SortOrder = eSortOrder
+            m_DataType = eDataType
+        End Sub
+
+        ''' <summary>Compares the column values with the list's FilterCompare, reversed for Descending.</summary>
+        Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
+            Dim eX As ListViewItem = CType(x, ListViewItem)
+            Dim eY As ListViewItem = CType(y, ListViewItem)
+            Dim iResult As Int32 = CType(eX.ListView, NetListView).FilterCompare( _
+                GetText(eX), GetText(eY), m_DataType)
+            If m_SortOrder = SortOrder.Descending Then Return -iResult
+            Return iResult
+        End Function
+
+        ''' <summary>Gets the text of the sorted column, empty if the row has no such cell.</summary>
+        Private Function GetText(ByVal e As ListViewItem) As String
+            If m_ColumnIndex >= e.SubItems.Count Then Return ""
+            Return e.SubItems(m_ColumnIndex).Text
+        End Function
+
+    End Class
+
+End Namespace
