@@ -5,5 +5,5 @@ cd "$(dirname "$0")"
 dotnet build example/Example.vbproj
 dotnet build tests/Tests.vbproj
 packages="$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')"
-timeout 300 xvfb-run -a mono "$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
-    tests/bin/Debug/net48/Tests.dll -parallel none
+timeout 300 xvfb-run -a -s "-screen 0 1280x1024x24" mono "$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
+    tests/bin/Debug/net48/Tests.dll -parallel none -noshadow

@@ -13,6 +13,7 @@ Public Class SortTests
         Assert.Equal({"Anna", "Bruno", "Carla", "Dario"}, Column(0))
         Click(Header, HeaderPoint(0))
         Assert.Equal({"Dario", "Carla", "Bruno", "Anna"}, Column(0))
+        Assert.Equal(SortArrow.Down, SortFlags(0))
         Assert.Equal({"0 Ascending", "0 Descending"}, oSorted)
         Assert.Equal(SortOrder.Descending, List.SortedOrder)
         Assert.Equal(List.AlternateBackColor, List.Items(1).BackColor)
@@ -23,6 +24,7 @@ Public Class SortTests
         Click(Header, HeaderPoint(0))
         Click(Header, HeaderPoint(0))
         Click(Header, HeaderPoint(2))
+        Assert.Equal({SortArrow.None, SortArrow.None, SortArrow.Up}, {SortFlags(0), SortFlags(1), SortFlags(2)})
         Assert.Equal(2, List.SortedColumn)
         Assert.Equal(SortOrder.Ascending, List.SortedOrder)
         Assert.Equal({"Dario", "Bruno", "Carla", "Anna"}, Column(0))
@@ -63,6 +65,7 @@ Public Class SortTests
     Public Sub AllowColumnSortingFalseStopsSorting()
         Click(Header, HeaderPoint(1))
         List.AllowColumnSorting = False
+        Assert.Equal(SortArrow.None, SortFlags(1))
         Assert.Equal(-1, List.SortedColumn)
         Assert.Equal(SortOrder.None, List.SortedOrder)
         Click(Header, HeaderPoint(0))

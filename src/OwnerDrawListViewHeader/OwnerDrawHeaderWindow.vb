@@ -212,7 +212,7 @@ Friend Class OwnerDrawHeaderWindow
                 End If
                 If ownerListView.HeadGradientEnabled Then
                     ' Pressed columns use a gradient lightened by 50 percent from both colors.
-                    If (e.State And ListViewItemStates.Selected) <> ListViewItemStates.Default Then
+                    If (e.State And ListViewItemStates.Selected) <> 0 Then
                         oLGB = CreateGradientBrush(e.Bounds, LightenColor(ownerListView.HeadGradientColor, 50), LightenColor(oC, 50))
                     Else
                         oLGB = CreateGradientBrush(e.Bounds, ownerListView.HeadGradientColor, oC)
@@ -223,7 +223,7 @@ Friend Class OwnerDrawHeaderWindow
                 Else
                     oG.FillRectangle(oBrushHeadBackColor, e.Bounds)
                 End If
-                If (e.State And ListViewItemStates.Selected) <> ListViewItemStates.Default Then
+                If (e.State And ListViewItemStates.Selected) <> 0 Then
                     If ownerListView.HeadGradientEnabled Then
                         Using oPen As New Pen(LightenColor(oC, 50))
                             oG.DrawLine(oPen, e.Bounds.Left, e.Bounds.Top, e.Bounds.Left, e.Bounds.Height)
