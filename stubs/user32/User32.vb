@@ -236,6 +236,8 @@ Public NotInheritable Class User32
                         BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(oHeader)) AndAlso _
                    Notify(oState, HDN_BEGINTRACKW, e.ColumnIndex) = 1 Then e.Cancel = True
             End Sub
+        AddHandler oHeader.HandleDestroyed, Sub(sender As Object, e As EventArgs) m_Styles.Remove(oHeader.Handle)
+        AddHandler oHeader.Disposed, Sub(sender As Object, e As EventArgs) m_Headers.Remove(oHeader)
         AddHandler oList.ColumnWidthChanged, Sub(sender As Object, e As EventArgs) LayoutFilterRow(oState)
         AddHandler oList.ColumnReordered, Sub(sender As Object, e As EventArgs) LayoutFilterRow(oState)
         AddHandler oState.Timer.Tick, _
