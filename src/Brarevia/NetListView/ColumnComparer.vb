@@ -19,16 +19,11 @@ Namespace Brarevia.NetListView
         Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
             Dim eX As ListViewItem = CType(x, ListViewItem)
             Dim eY As ListViewItem = CType(y, ListViewItem)
-            Dim iResult As Int32 = CType(eX.ListView, NetListView).FilterCompare( _
-                GetText(eX), GetText(eY), m_DataType)
+            Dim oList As NetListView = CType(eX.ListView, NetListView)
+            Dim iResult As Int32 = oList.FilterCompare(oList.GetSubItemTextValue(eX, m_ColumnIndex), _
+                oList.GetSubItemTextValue(eY, m_ColumnIndex), m_DataType)
             If m_SortOrder = SortOrder.Descending Then Return -iResult
             Return iResult
-        End Function
-
-        ''' <summary>Gets the text of the sorted column, empty if the row has no such cell.</summary>
-        Private Function GetText(ByVal e As ListViewItem) As String
-            If m_ColumnIndex >= e.SubItems.Count Then Return ""
-            Return e.SubItems(m_ColumnIndex).Text
         End Function
 
     End Class

@@ -526,7 +526,7 @@ Namespace Brarevia.NetListView
         End Function
 
         ''' <summary>Get text value of specified subitem, if any.</summary>
-        Private Function GetSubItemTextValue(ByVal e As ListViewItem, ByVal m As Int32) As String
+        Friend Function GetSubItemTextValue(ByVal e As ListViewItem, ByVal m As Int32) As String
 
             ' Check if param are correct.
             If e Is Nothing Then Return ""
