@@ -12,7 +12,6 @@ Public MustInherit Class ListFixture
     Protected Const WM_LBUTTONDOWN As Integer = &H201
     Protected Const WM_LBUTTONUP As Integer = &H202
     Protected Const WM_RBUTTONDOWN As Integer = &H204
-    Protected Const WM_RBUTTONUP As Integer = &H205
 
     Protected ReadOnly Form As New Form With {.ClientSize = New Size(420, 220)}
     Protected ReadOnly List As New NetListView
@@ -51,13 +50,11 @@ Public MustInherit Class ListFixture
     End Function
 
     ''' <summary>Hands a message to a control's own WndProc, as Windows would deliver it.</summary>
-    Protected Shared Function Deliver(ByVal oControl As Control, ByVal iMsg As Integer, _
-                                      ByVal wParam As IntPtr, ByVal lParam As IntPtr) As IntPtr
-        Dim oArgs() As Object = {Message.Create(oControl.Handle, iMsg, wParam, lParam)}
+    Protected Shared Sub Deliver(ByVal oControl As Control, ByVal iMsg As Integer, _
+                                 ByVal wParam As IntPtr, ByVal lParam As IntPtr)
         GetType(Control).GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic) _
-            .Invoke(oControl, oArgs)
-        Return CType(oArgs(0), Message).Result
-    End Function
+            .Invoke(oControl, {Message.Create(oControl.Handle, iMsg, wParam, lParam)})
+    End Sub
 
     ''' <summary>The list's header window.</summary>
     Protected ReadOnly Property Header() As Control
