@@ -162,14 +162,10 @@ Public NotInheritable Class User32
                 Return 1
             Case HDM_HITTEST
                 Dim eHit As HitTestInfo = CType(Marshal.PtrToStructure(lParam, GetType(HitTestInfo)), HitTestInfo)
-                eHit.Item = -1 : eHit.Flags = HHT_NOWHERE
-                For Each iColumn As Integer In DisplayOrder(oState.List)
-                    Dim rCell As Rectangle = CellBounds(oState, iColumn)
-                    If rCell.Contains(eHit.Location) Then
-                        eHit.Item = iColumn
-                        eHit.Flags = If(rCell.Right - eHit.Location.X <= 3, HHT_ONDIVIDER, HHT_ONHEADER)
-                    End If
-                Next
+                eHit.Item = ColumnAt(oState, eHit.Location) : eHit.Flags = HHT_NOWHERE
+                If eHit.Item >= 0 Then
+                    eHit.Flags = If(CellBounds(oState, eHit.Item).Right - eHit.Location.X <= 3, HHT_ONDIVIDER, HHT_ONHEADER)
+                End If
                 Marshal.StructureToPtr(eHit, lParam, False)
                 Return eHit.Item
             Case HDM_GETITEMA, HDM_GETITEMW
