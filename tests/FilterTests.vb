@@ -95,6 +95,7 @@ Public Class FilterTests
         List.HeadFilterBar = False
         Assert.Empty(Header.Controls.OfType(Of TextBox)())
         Assert.Empty(List.AllItems)
+        Assert.Equal({"Anna", "Bruno", "Carla", "Dario"}, Column(0))
     End Sub
 
 End Class

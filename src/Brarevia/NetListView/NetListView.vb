@@ -1586,7 +1586,9 @@ Namespace Brarevia.NetListView
                             Next
                         End If
                     Else
-                        ' Disable HeadFilterBar property, alloc small array.
+                        ' Disable HeadFilterBar property, alloc small array. Every row is shown
+                        ' again first, while the bar is still on.
+                        m_Filters.Clear() : FilterBarApplyFilter()
                         m_HeadFilterBar = False
                         If m_AllItems Is Nothing Then
                             m_AllItems = New List(Of ListViewItem)
