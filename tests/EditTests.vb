@@ -77,9 +77,14 @@ Public Class EditTests
         ClickCell(3, 2)
         Dim oButton As Button = List.Controls.OfType(Of Button)().Single()
         Assert.True(oButton.Visible)
-        oButton.PerformClick()
+        Cursor.Position = oButton.PointToScreen(New Point(oButton.Width \ 2, oButton.Height \ 2))
+        WaitFor(Function() oButton.RectangleToScreen(oButton.ClientRectangle).Contains(Control.MousePosition))
+        MouseButton(True)
+        MouseButton(False)
+        Assert.True(WaitFor(Function() oClicked IsNot Nothing))
         Assert.Equal(2, oClicked.SubItemIndex)
         Assert.Equal("2022-07-09", oClicked.Text)
+        Assert.True(List.EditControl.Visible)
     End Sub
 
     <Fact>

@@ -110,6 +110,8 @@ Public NotInheritable Class User32
     Private Shared ReadOnly m_Paints As New Dictionary(Of IntPtr, Graphics)
     Private Shared ReadOnly m_WndProc As MethodInfo = _
         GetType(Control).GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic)
+    Private Shared ReadOnly m_SetZOrder As MethodInfo = GetType(Control).Assembly _
+        .GetType("System.Windows.Forms.XplatUI").GetMethod("SetZOrder", BindingFlags.Static Or BindingFlags.NonPublic)
 
     Private Sub New()
     End Sub
@@ -215,7 +217,7 @@ Public NotInheritable Class User32
         Return 0
     End Function
 
-    ''' <summary>Hooks a list's header once: its right clicks, width changes and filter row.</summary>
+    ''' <summary>Hooks a list once: its header's right clicks, width changes and filter row, and its edit box and button.</summary>
     Private Shared Function Hook(ByVal oList As ListView) As HeaderState
         Dim oHeader As Control = HeaderOf(oList)
         If m_Headers.ContainsKey(oHeader) Then Return m_Headers(oHeader)
@@ -232,6 +234,14 @@ Public NotInheritable Class User32
                         BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(oHeader)) AndAlso _
                    Notify(oState, HDN_BEGINTRACKW, e.ColumnIndex) = 1 Then e.Cancel = True
             End Sub
+        ' Mono keeps the list's own row and header windows above the children that the list adds,
+        ' so when the inline edit box takes the focus those children are raised over them. The
+        ' edit button takes no focus, so that its click leaves the box in edit, as on Windows.
+        For Each oChild As Control In oList.Controls
+            If TypeOf oChild Is TextBox Then AddHandler oChild.GotFocus, Sub(sender As Object, e As EventArgs) RaiseChildren(oList)
+            If TypeOf oChild Is Button Then GetType(Control).GetMethod("SetStyle", _
+                BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(oChild, {ControlStyles.Selectable, False})
+        Next
         AddHandler oHeader.HandleDestroyed, Sub(sender As Object, e As EventArgs) m_Styles.Remove(oHeader.Handle)
         AddHandler oHeader.Disposed, Sub(sender As Object, e As EventArgs) m_Headers.Remove(oHeader)
         AddHandler oList.ColumnWidthChanged, Sub(sender As Object, e As EventArgs) LayoutFilterRow(oState)
@@ -247,6 +257,12 @@ Public NotInheritable Class User32
             End Sub
         Return oState
     End Function
+
+    Private Shared Sub RaiseChildren(ByVal oList As ListView)
+        For Each oChild As Control In oList.Controls
+            If oChild.Visible Then m_SetZOrder.Invoke(Nothing, {oChild.Handle, IntPtr.Zero, True, False})
+        Next
+    End Sub
 
     Private Shared Function HeaderOf(ByVal oList As ListView) As Control
         Return CType(GetType(ListView).GetField("header_control", _
