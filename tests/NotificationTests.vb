@@ -14,11 +14,13 @@ Public Class NotificationTests
 
     ''' <summary>Delivers a list-view notification reflected back to the list, as Windows does.</summary>
     Private Sub Reflect(ByVal iCode As Integer, ByVal iIndex As Integer)
-        Dim pNotify As IntPtr = Marshal.AllocHGlobal(32)
+        ' Native layout: the window handle and the pointer-sized sender ID, then the code, then
+        ' the item index after the header's padding.
+        Dim pNotify As IntPtr = Marshal.AllocHGlobal(8 * IntPtr.Size)
         Marshal.WriteIntPtr(pNotify, 0, List.Handle)
-        Marshal.WriteInt32(pNotify, 8, 0)
-        Marshal.WriteInt32(pNotify, 12, iCode)
-        Marshal.WriteInt32(pNotify, 16, iIndex)
+        Marshal.WriteIntPtr(pNotify, IntPtr.Size, New IntPtr(7))
+        Marshal.WriteInt32(pNotify, 2 * IntPtr.Size, iCode)
+        Marshal.WriteInt32(pNotify, 3 * IntPtr.Size, iIndex)
         Deliver(List, &H204E, IntPtr.Zero, pNotify)
         Marshal.FreeHGlobal(pNotify)
     End Sub

@@ -137,7 +137,7 @@ Namespace WindowInterop
 		''' </summary>
 		Public Structure NotifyHeader
 			Public HwndFrom As IntPtr
-			Public IdFrom As Integer
+			Public IdFrom As IntPtr
 			Public Code As Integer
 		End Structure
 		''' <summary>

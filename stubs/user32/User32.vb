@@ -73,11 +73,16 @@ Public NotInheritable Class User32
         Public Bottom As Integer
     End Structure
 
+    ''' <summary>The project's NotifyHeader: Windows' NMHDR, whose IdFrom is pointer-sized.</summary>
+    Private Structure NotifyHeader
+        Public HwndFrom As IntPtr
+        Public IdFrom As IntPtr
+        Public Code As Integer
+    End Structure
+
     ''' <summary>The project's NotifyItemInfo.</summary>
     Private Structure NotifyItemInfo
-        Public HwndFrom As IntPtr
-        Public IdFrom As Integer
-        Public Code As Integer
+        Public Header As NotifyHeader
         Public ItemIndex As Integer
         Public SubItemIndex As Integer
         Public ItemParam As IntPtr
@@ -311,8 +316,8 @@ Public NotInheritable Class User32
     Private Shared Function Notify(ByVal oState As HeaderState, ByVal iCode As Integer, ByVal iColumn As Integer) As Integer
         Dim pNotify As IntPtr = Marshal.AllocHGlobal(Marshal.SizeOf(GetType(NotifyItemInfo)))
         Try
-            Marshal.StructureToPtr(New NotifyItemInfo With {.HwndFrom = oState.Header.Handle, _
-                .Code = iCode, .ItemIndex = iColumn}, pNotify, False)
+            Marshal.StructureToPtr(New NotifyItemInfo With {.Header = New NotifyHeader With { _
+                .HwndFrom = oState.Header.Handle, .Code = iCode}, .ItemIndex = iColumn}, pNotify, False)
             Dim oArgs() As Object = {Message.Create(oState.List.Handle, WM_NOTIFY, IntPtr.Zero, pNotify)}
             m_WndProc.Invoke(oState.List, oArgs)
             Return CType(oArgs(0), Message).Result.ToInt32()

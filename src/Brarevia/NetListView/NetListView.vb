@@ -931,7 +931,7 @@ Namespace Brarevia.NetListView
                             ' change, so the filters are applied again below.
                             bTextChange = True
                             ' Update the item.
-                            m_EditColumn.SubItem.Text = m_TextBox.Text
+                            m_EditColumn.SubItem.Text = m_EditColumn.Text
                         End If
 
                     End If
@@ -2280,7 +2280,7 @@ Namespace Brarevia.NetListView
                                             ' the control and never shown.
                                             frmPopUp.SourceListView = Nothing
                                         End If
-                                        frmPopUp = Nothing
+                                        frmPopUp.Dispose() : frmPopUp = Nothing
                                     End If
                                 Case -312 ' HDN_FILTERCHANGE
                                     ' A negative item index means every filter was cleared,
