@@ -188,7 +188,7 @@ Namespace WindowInterop
 			Public Param As IntPtr
 			Public Flags As Integer
 			Public State As Integer
-			Public StateMask As Integer
+			Public StateMask As IntPtr
 			Public Image As Integer
 			Public Indent As Integer
 			Public GroupId As UInteger

@@ -45,7 +45,7 @@ Public NotInheritable Class User32
         Public Bitmap As IntPtr
         Public TextMax As Integer
         Public Format As Integer
-        Public Param As Integer
+        Public Param As IntPtr
         Public Image As Integer
         Public Order As Integer
         Public FilterType As UInteger
@@ -179,7 +179,7 @@ Public NotInheritable Class User32
                 Dim eItem As HeaderItem = CType(Marshal.PtrToStructure(lParam, GetType(HeaderItem)), HeaderItem)
                 If (eItem.Mask And HDI_WIDTH) <> 0 Then eItem.Width = oState.List.Columns(wParam).Width
                 If (eItem.Mask And HDI_FORMAT) <> 0 Then eItem.Format = Kept(oState.Formats, wParam)
-                If (eItem.Mask And HDI_LPARAM) <> 0 Then eItem.Param = Kept(oState.Params, wParam)
+                If (eItem.Mask And HDI_LPARAM) <> 0 Then eItem.Param = New IntPtr(Kept(oState.Params, wParam))
                 If (eItem.Mask And HDI_FILTER) <> 0 Then
                     Dim eText As TextFilter = CType(Marshal.PtrToStructure(eItem.Filter, GetType(TextFilter)), TextFilter)
                     Dim aBytes() As Byte = Text.Encoding.UTF8.GetBytes(FilterOf(oState, wParam))
@@ -193,7 +193,7 @@ Public NotInheritable Class User32
                 Dim eItem As HeaderItem = CType(Marshal.PtrToStructure(lParam, GetType(HeaderItem)), HeaderItem)
                 If (eItem.Mask And HDI_WIDTH) <> 0 Then oState.List.Columns(wParam).Width = eItem.Width
                 If (eItem.Mask And HDI_FORMAT) <> 0 Then oState.Formats(wParam) = eItem.Format
-                If (eItem.Mask And HDI_LPARAM) <> 0 Then oState.Params(wParam) = eItem.Param
+                If (eItem.Mask And HDI_LPARAM) <> 0 Then oState.Params(wParam) = eItem.Param.ToInt32()
                 If (eItem.Mask And HDI_FILTER) <> 0 Then
                     Dim eText As TextFilter = CType(Marshal.PtrToStructure(eItem.Filter, GetType(TextFilter)), TextFilter)
                     SetFilter(oState, wParam, Marshal.PtrToStringAnsi(eText.Text))
