@@ -360,7 +360,7 @@ Friend Class OwnerDrawHeaderWindow
                                     mouseIndex = SendMessage(m.HWnd, HDM_HITTEST, IntPtr.Zero, hitInfo)
                                     ' A divider hit or a different column means this column is not
                                     ' under the mouse.
-                                    If (hitInfo.HoverTime = HHT_ONDIVIDER) OrElse _
+                                    If (hitInfo.Flags = HHT_ONDIVIDER) OrElse _
                                             (mouseIndex <> iIndex) Then
                                         mouseIndex = -1
                                     End If
@@ -547,16 +547,16 @@ Friend Class OwnerDrawHeaderWindow
                 oItem.Mask = HDI_WIDTH
                 SendMessage(Handle, HDM_GETITEM, IntPtr.Zero, oItem)
                 If enabled Then
-                    oItem.ItemIndex += 1
+                    oItem.Width += 1
                 Else
-                    oItem.ItemIndex += -1
+                    oItem.Width += -1
                 End If
                 oItem.Mask = HDI_WIDTH
                 SendMessage(Handle, HDM_SETITEM, IntPtr.Zero, oItem)
                 If enabled Then
-                    oItem.ItemIndex += -1
+                    oItem.Width += -1
                 Else
-                    oItem.ItemIndex += 1
+                    oItem.Width += 1
                 End If
                 oItem.Mask = HDI_WIDTH
                 SendMessage(Handle, HDM_SETITEM, IntPtr.Zero, oItem)
@@ -579,14 +579,14 @@ Friend Class OwnerDrawHeaderWindow
             New IntPtr(column), oItem)
         Select Case order
             Case SortOrder.Ascending
-                If (oItem.State And HDF_SORTDOWN) > 0 Then oItem.State = oItem.State And Not HDF_SORTDOWN
-                If (oItem.State And HDF_SORTUP) = 0 Then oItem.State = oItem.State Or HDF_SORTUP
+                If (oItem.Format And HDF_SORTDOWN) > 0 Then oItem.Format = oItem.Format And Not HDF_SORTDOWN
+                If (oItem.Format And HDF_SORTUP) = 0 Then oItem.Format = oItem.Format Or HDF_SORTUP
             Case SortOrder.Descending
-                If (oItem.State And HDF_SORTUP) > 0 Then oItem.State = oItem.State And Not HDF_SORTUP
-                If (oItem.State And HDF_SORTDOWN) = 0 Then oItem.State = oItem.State Or HDF_SORTDOWN
+                If (oItem.Format And HDF_SORTUP) > 0 Then oItem.Format = oItem.Format And Not HDF_SORTUP
+                If (oItem.Format And HDF_SORTDOWN) = 0 Then oItem.Format = oItem.Format Or HDF_SORTDOWN
             Case SortOrder.None
-                If (oItem.State And HDF_SORTDOWN) > 0 Then oItem.State = oItem.State And Not HDF_SORTDOWN
-                If (oItem.State And HDF_SORTUP) > 0 Then oItem.State = oItem.State And Not HDF_SORTUP
+                If (oItem.Format And HDF_SORTDOWN) > 0 Then oItem.Format = oItem.Format And Not HDF_SORTDOWN
+                If (oItem.Format And HDF_SORTUP) > 0 Then oItem.Format = oItem.Format And Not HDF_SORTUP
         End Select
         SendMessage(Handle, HDM_SETITEM, _
             New IntPtr(column), oItem)

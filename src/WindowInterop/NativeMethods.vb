@@ -110,7 +110,7 @@ Namespace WindowInterop
 		End Structure
 		Public Structure TextEntry
 			Public Text As String
-			Public Index As Integer
+			Public Length As Integer
 		End Structure
 		''' <summary>
 		''' The eight reserved integers fill the 32 reserved bytes at the end of the native paint
@@ -173,8 +173,8 @@ Namespace WindowInterop
 		''' <remarks></remarks>
 		Public Structure MouseHitInfo
 			Public Location As Point
-			Public HoverTime As UInteger
-			Public Code As Integer
+			Public Flags As UInteger
+			Public Item As Integer
 		End Structure
 		''' <summary>
 		''' The Auto character set marshals Text as a Unicode pointer on NT-based Windows, matching
@@ -183,16 +183,16 @@ Namespace WindowInterop
 		<StructLayout(LayoutKind.Sequential, CharSet:=CharSet.Auto)> _
 		Public Structure ListItemInfo
 			Public Mask As Integer
-			Public ItemIndex As Integer
+			Public Width As Integer
 			Public Text As String
+			Public Bitmap As IntPtr
+			Public TextMax As Integer
+			Public Format As Integer
 			Public Param As IntPtr
-			Public Flags As Integer
-			Public State As Integer
-			Public StateMask As IntPtr
 			Public Image As Integer
-			Public Indent As Integer
-			Public GroupId As UInteger
-			Public ExtraParam As IntPtr
+			Public Order As Integer
+			Public FilterType As UInteger
+			Public Filter As IntPtr
 		End Structure
 	#End Region
 	End Class

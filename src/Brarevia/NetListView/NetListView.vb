@@ -1404,10 +1404,10 @@ Namespace Brarevia.NetListView
                 If Not m_AddOnManager Is Nothing AndAlso m_AddOnManager.IsHandleValid() Then
                     Dim eFI As New NativeMethods.ListItemInfo()
                     ' The getter and setter use the same mask and carry the data type in
-                    ' StateMask, so the two must stay matched.
-                    eFI.Mask = 8 : eFI.StateMask = 0
+                    ' Param, so the two must stay matched.
+                    eFI.Mask = 8 : eFI.Param = 0
                     NativeMethods.SendMessage(m_AddOnManager.Handle, HDM_GETITEMW, iColumn, eFI)
-                    Return CType(eFI.StateMask, ListViewFilterDataType)
+                    Return CType(eFI.Param, ListViewFilterDataType)
                 End If
                 Return ListViewFilterDataType.String
             End Get
@@ -1417,7 +1417,7 @@ Namespace Brarevia.NetListView
                 If Not m_AddOnManager Is Nothing AndAlso m_AddOnManager.IsHandleValid() AndAlso _
                    iColumn < FilterCount Then
                     Dim eFI As New NativeMethods.ListItemInfo()
-                    eFI.Mask = 8 : eFI.StateMask = CInt(s)
+                    eFI.Mask = 8 : eFI.Param = CInt(s)
                     NativeMethods.SendMessage(m_AddOnManager.Handle, HDM_SETITEMW, iColumn, eFI)
                 End If
             End Set
@@ -1494,21 +1494,21 @@ Namespace Brarevia.NetListView
                 If Not m_AddOnManager Is Nothing AndAlso m_AddOnManager.IsHandleValid() Then
                     If iColumn >= FilterCount Then Return ""
                     Dim eFT As New NativeMethods.TextEntry()
-                    ' A 64-character buffer is passed to the header, and Index carries its length.
+                    ' A 64-character buffer is passed to the header, with its size in Length.
                     ' The setter passes the same size.
                     eFT.Text = New String(New Char(63) {})
-                    eFT.Index = eFT.Text.Length
+                    eFT.Length = eFT.Text.Length
                     Dim eFI As New NativeMethods.ListItemInfo()
-                    eFI.Mask = 256 : eFI.GroupId = 0UI
+                    eFI.Mask = 256 : eFI.FilterType = 0UI
                     ' The text structure is marshalled into unmanaged memory for the call and read
                     ' back afterwards. Each allocation here is freed before returning.
-                    eFI.ExtraParam = Marshal.AllocCoTaskMem(Marshal.SizeOf(eFT))
-                    Marshal.StructureToPtr(eFT, eFI.ExtraParam, False)
+                    eFI.Filter = Marshal.AllocCoTaskMem(Marshal.SizeOf(eFT))
+                    Marshal.StructureToPtr(eFT, eFI.Filter, False)
                     ' Call unmanaged code.
                     NativeMethods.SendMessage(m_AddOnManager.Handle, HDM_GETITEMA, iColumn, eFI)
-                    eFT = CType(Marshal.PtrToStructure(eFI.ExtraParam, GetType(NativeMethods.TextEntry)), _
+                    eFT = CType(Marshal.PtrToStructure(eFI.Filter, GetType(NativeMethods.TextEntry)), _
                                                        NativeMethods.TextEntry)
-                    Marshal.FreeCoTaskMem(eFI.ExtraParam)
+                    Marshal.FreeCoTaskMem(eFI.Filter)
                     ' Text that begins with the marker string checked here is reported as no
                     ' filter.
                     If eFT.Text.StartsWith(StringDecoder.Decode("PwA=")) Then Return ""
@@ -1520,14 +1520,14 @@ Namespace Brarevia.NetListView
                 If Not m_AddOnManager Is Nothing AndAlso m_AddOnManager.IsHandleValid() AndAlso _
                    iColumn < FilterCount Then
                     Dim eFT As New NativeMethods.TextEntry()
-                    eFT.Text = sFilter : eFT.Index = 64
+                    eFT.Text = sFilter : eFT.Length = 64
                     Dim eFI As New NativeMethods.ListItemInfo()
-                    eFI.Mask = 256 : eFI.GroupId = 0UI
-                    eFI.ExtraParam = Marshal.AllocCoTaskMem(Marshal.SizeOf(eFT))
-                    Marshal.StructureToPtr(eFT, eFI.ExtraParam, False)
+                    eFI.Mask = 256 : eFI.FilterType = 0UI
+                    eFI.Filter = Marshal.AllocCoTaskMem(Marshal.SizeOf(eFT))
+                    Marshal.StructureToPtr(eFT, eFI.Filter, False)
                     ' Call unmanaged code.
                     NativeMethods.SendMessage(m_AddOnManager.Handle, HDM_SETITEMA, iColumn, eFI)
-                    Marshal.FreeCoTaskMem(eFI.ExtraParam)
+                    Marshal.FreeCoTaskMem(eFI.Filter)
                 End If
             End Set
         End Property
@@ -2233,7 +2233,7 @@ Namespace Brarevia.NetListView
                             NativeMethods.GetCursorPos(pCursor)
                             NativeMethods.ScreenToClient(hHeader, pCursor)
                             Dim eHit As NativeMethods.MouseHitInfo = New NativeMethods.MouseHitInfo()
-                            eHit.HoverTime = 2UI
+                            eHit.Flags = 2UI
                             eHit.Location = pCursor
                             NativeMethods.SendMessage(hHeader, HDM_HITTEST, IntPtr.Zero, eHit)
                             Select Case eNotify.Header.Code
@@ -2250,13 +2250,13 @@ Namespace Brarevia.NetListView
                                     End If
                                 Case -5 ' NM_RCLICK: the user has right-clicked the header
                                     ' Inform user in right button is pressed.
-                                    RaiseEvent ColumnRightClick(Me, eHit.Code)
+                                    RaiseEvent ColumnRightClick(Me, eHit.Item)
                                     ' If the user want to enable column change display order.
                                     If m_AllowColumnSwapping AndAlso Not m_ParentForm Is Nothing Then
-                                        Dim rHead As Rectangle = GetHeadedRect(eHit.Code)
+                                        Dim rHead As Rectangle = GetHeadedRect(eHit.Item)
                                         Dim frmPopUp As New App.ColumnOrder.ColumnOrderForm()
                                         frmPopUp.SourceListView = Me
-                                        frmPopUp.SourceColumnIndex = eHit.Code
+                                        frmPopUp.SourceColumnIndex = eHit.Item
                                         If frmPopUp.LoadColumns() Then
                                             Dim pTS As Point = _
                                                 PointToScreen(New Point(rHead.X, rHead.Y + _
