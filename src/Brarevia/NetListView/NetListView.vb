@@ -256,26 +256,26 @@ Namespace Brarevia.NetListView
         End Function
 
         ''' <summary>Compare filter item with specified filter classifier.</summary>
-        Private Function IsFilterCompareTo(ByVal e As ListViewItem, _
-                                           ByVal m As NativeMethods.ListViewFilterInfo) As Boolean
+        Private Function IsFilterCompareTo(ByVal eItem As ListViewItem, _
+                                           ByVal eFilter As NativeMethods.ListViewFilterInfo) As Boolean
 
             ' Contains skips typed comparison and always matches text.
-            If m.CompareType = ListViewFilterCompareType.Contains Then
-                Return FilterContains(GetSubItemTextValue(e, m.ColumnIndex), m.Text)
+            If eFilter.CompareType = ListViewFilterCompareType.Contains Then
+                Return FilterContains(GetSubItemTextValue(eItem, eFilter.ColumnIndex), eFilter.Text)
             End If
 
             ' Compare values
             Dim iResult As Int32
             ' Both sides are lowercased for every data type, not only String.
             If m_FilterIgnoreCase Then
-                iResult = FilterCompare(GetSubItemTextValue(e, m.ColumnIndex).ToLower(), _
-                                         m.Text.ToLower(), m.DataType)
+                iResult = FilterCompare(GetSubItemTextValue(eItem, eFilter.ColumnIndex).ToLower(), _
+                                         eFilter.Text.ToLower(), eFilter.DataType)
             Else
-                iResult = FilterCompare(GetSubItemTextValue(e, m.ColumnIndex), m.Text, _
-                                        m.DataType)
+                iResult = FilterCompare(GetSubItemTextValue(eItem, eFilter.ColumnIndex), eFilter.Text, _
+                                        eFilter.DataType)
             End If
 
-            Select Case m.CompareType
+            Select Case eFilter.CompareType
                 Case ListViewFilterCompareType.Equal
                     ' iResult compares the cell value with the filter text, so a filter of ">5"
                     ' keeps rows whose value is greater than 5.
@@ -364,7 +364,7 @@ Namespace Brarevia.NetListView
         End Function
 
         ''' <summary>Gets the column display order of the NetListView Control.</summary>
-        Private Function GetColsWidth() As Int32()
+        Private Function GetColumnOrder() As Int32()
 
             ' Allocates memory necessary to return column Order.
             Dim pnIntArray As IntPtr = Marshal.AllocHGlobal( _
@@ -426,7 +426,7 @@ Namespace Brarevia.NetListView
             eItem = GetItemAt(x, y)
             If Not eItem Is Nothing Then
                 Dim eRect As Rectangle
-                Dim ColsOrder() As Int32 = GetColsWidth()
+                Dim ColsOrder() As Int32 = GetColumnOrder()
                 Dim iX As Int32 = 0
                 eRect = eItem.GetBounds(ItemBoundsPortion.Entire)
                 ' The item's left edge already reflects horizontal scrolling, so x is measured
@@ -457,7 +457,7 @@ Namespace Brarevia.NetListView
             Dim bi As Int32 = 0     ' Column cache
             Dim eCol As ColumnHeader    ' Variable used to access column object
 
-            Dim ColsOrder() As Int32 = GetColsWidth()
+            Dim ColsOrder() As Int32 = GetColumnOrder()
 
             Dim eRect As Rectangle = Rectangle.Empty
 
@@ -526,21 +526,21 @@ Namespace Brarevia.NetListView
         End Function
 
         ''' <summary>Get text value of specified subitem, if any.</summary>
-        Friend Function GetSubItemTextValue(ByVal e As ListViewItem, ByVal m As Int32) As String
+        Friend Function GetSubItemTextValue(ByVal eItem As ListViewItem, ByVal iColumn As Int32) As String
 
             ' Check if param are correct.
-            If e Is Nothing Then Return ""
+            If eItem Is Nothing Then Return ""
 
             ' First column is always item.
-            If m = 0 Then Return e.Text
+            If iColumn = 0 Then Return eItem.Text
 
             ' Check if subitem is instanced
-            If m >= e.SubItems.Count OrElse e.SubItems.Item(m) Is Nothing Then
+            If iColumn >= eItem.SubItems.Count OrElse eItem.SubItems.Item(iColumn) Is Nothing Then
                 ' Subitems contains null String, so return empty value
                 Return ""
             End If
             ' elsewhere return subitem value.
-            Return e.SubItems.Item(m).Text
+            Return eItem.SubItems.Item(iColumn).Text
 
         End Function
 
@@ -2040,11 +2040,11 @@ Namespace Brarevia.NetListView
         Private Sub NetListView_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
             ' Check if button left.
             If e.Button = Windows.Forms.MouseButtons.Left Then
-                Dim iI As Int32, iK As ListViewItem = Nothing
-                iI = GetItemAtColumn(e.X, e.Y, iK)
+                Dim iColumn As Int32, eItem As ListViewItem = Nothing
+                iColumn = GetItemAtColumn(e.X, e.Y, eItem)
                 ' A left click on a cell starts an edit there. EditReset decides whether the
                 ' current mode allows it.
-                If iI >= 0 Then EditReset(iK, iI)
+                If iColumn >= 0 Then EditReset(eItem, iColumn)
             End If
         End Sub
 
