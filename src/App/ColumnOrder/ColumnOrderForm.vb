@@ -56,7 +56,7 @@ Friend Class ColumnOrderForm
                 ItemIndex = Me.LstColumns.Items.Add(SortString)
                 Me.ColumnIndexMap(ItemIndex) = Me.SourceListView.Columns(i).Index
                 ' get the DisplayIndex so we can set the column to it
-                Me.DisplayIndexMap(ItemIndex) = CType(Me.SourceListView.Columns(i).DisplayIndex, Integer)
+                Me.DisplayIndexMap(ItemIndex) = Me.SourceListView.Columns(i).DisplayIndex
                 isRightToLeft = False
                 If Me.LstColumns.RightToLeft = RightToLeft.Inherit Then
                     isRightToLeft = Me.SourceListView.RightToLeft = RightToLeft.Yes

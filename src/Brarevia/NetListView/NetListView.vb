@@ -2151,9 +2151,8 @@ Namespace Brarevia.NetListView
 
         ''' <summary>Draws the column header when its bounds are not empty.</summary>
         Friend Sub DrawColumnHeaderIfVisible(ByVal e As DrawListViewColumnHeaderEventArgs)
-            Dim rX As Rectangle = e.Bounds
             ' Headers with no width or height are skipped.
-            If rX.Width <= 0 Then Exit Sub
+            If e.Bounds.Width <= 0 Then Exit Sub
             If e.Bounds.Height <= 0 Then Exit Sub
             MyBase.OnDrawColumnHeader(e)
         End Sub
